@@ -470,9 +470,9 @@ Public Class frmEtc
                 temp &= "TPS sensor slope the same" + vbNewLine
             End If
 
-            ' Same test on entries 2 and 3 of the same arrays.
-            s1 = engineData.etcTps100Percent(2) - engineData.etcTps0Percent(2)
-            s2 = engineData.etcTps100Percent(3) - engineData.etcTps0Percent(3)
+            ' Same test on the pedal sensors A and B.
+            s1 = engineData.etcPps100Percent(0) - engineData.etcPps0Percent(0)
+            s2 = engineData.etcPps100Percent(1) - engineData.etcPps0Percent(1)
             If s1 > 0 And s2 > 0 Then
                 temp &= "PPS sensor slope the same" + vbNewLine
             End If
@@ -1658,7 +1658,7 @@ Public Class frmEtc
     End Sub
     ''' <summary>
     ''' CShort rounds the value to a whole number, with halves going to even (2.5 becomes 2).
-    ''' Changes go into engineData and the boxes reload.
+    ''' Changes go into engineData, are sent in block 1, and the boxes reload.
     ''' </summary>
     Private Sub controlTextLostFocus(ByVal sender As Object, ByVal e As EventArgs)
         Dim i As Integer, j As Integer, temp As Short
@@ -1673,11 +1673,13 @@ Public Class frmEtc
             Case 0
                 If temp <> engineData.etcGainP Then
                     engineData.etcGainP = temp
+                    frmEthernet.WriteEtc(1)
                     state = True
                 End If
             Case 1
                 If temp <> engineData.etcGainI Then
                     engineData.etcGainI = temp
+                    frmEthernet.WriteEtc(1)
                     state = True
                 End If
             Case Else
@@ -1690,9 +1692,9 @@ Public Class frmEtc
     ''' Returns percent x 10 as a Short, e.g. 37.5 becomes 375.
     ''' </summary>
     Private Function tpsToEcuUnits(ByVal percent As Single) As Short
-        ' Capping at 1500 keeps the result at most 1500 x 10 = 15000, within Short range.
+        ' Capping at -1500..1500 keeps the result within -15000..15000, in Short range.
         If percent > 1500 Then percent = 1500
-        If percent < -1500 Then percent = 1500
+        If percent < -1500 Then percent = -1500
         Return percent * 10
     End Function
     Private Function ecuUnitsToTps(ByVal percent As Short) As Single
