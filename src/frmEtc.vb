@@ -1704,6 +1704,16 @@ Public Class frmEtc
        Handles menuSmooth.Click
         Call smooth()
     End Sub
+    ''' <summary>
+    ''' Hands Ctrl+H to Interpolate, since Mono passes no shortcut to a context menu that is closed.
+    ''' </summary>
+    Protected Overrides Function ProcessCmdKey(ByRef msg As Message, ByVal keyData As Keys) As Boolean
+        If keyData = menuSmooth.ShortcutKeys Then
+            menuSmooth.PerformClick()
+            Return True
+        End If
+        Return MyBase.ProcessCmdKey(msg, keyData)
+    End Function
 
     ''' <summary>
     ''' Interpolates across the selected columns of the focused grid, writes that grid's arrays and
