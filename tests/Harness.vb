@@ -27,6 +27,11 @@ Public Module Harness
             Return Global.syvaRia.My.MyProject.Forms.frmMain
         End Get
     End Property
+    Public ReadOnly Property ethernet As frmEthernet
+        Get
+            Return Global.syvaRia.My.MyProject.Forms.frmEthernet
+        End Get
+    End Property
     Public ReadOnly Property etc As frmEtc
         Get
             Return Global.syvaRia.My.MyProject.Forms.frmEtc
@@ -34,10 +39,16 @@ Public Module Harness
     End Property
 
     ''' <summary>
-    ''' Connects to the stand-in ECU with the main window's menu and opens the ETC window from it.
+    ''' Zeroes every setting in the stand-in ECU, then connects to it with the main window's menu and
+    ''' opens the ETC window from it.
     ''' </summary>
     Public Sub openConnected()
-        Global.syvaRia.My.MyProject.Forms.frmEthernet.ecuAddress = ecuAddress
+        ethernet.ecuAddress = ecuAddress
+        main.menuConnect.PerformClick()
+        engineData = engineDataType.sized()
+        For block As Integer = 0 To 19
+            ethernet.WriteEtc(block)
+        Next
         main.menuConnect.PerformClick()
         main.menuEtc.PerformClick()
         ecuSaid(Nothing)
@@ -47,7 +58,9 @@ Public Module Harness
     ''' A private field of the ETC window, such as one of its controls.
     ''' </summary>
     Public Function etcField(ByVal name As String) As Object
-        Return GetType(frmEtc).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(etc)
+        Dim field As FieldInfo = GetType(frmEtc).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance)
+        If field Is Nothing Then Return GetType(frmEtc).GetProperty(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(etc)
+        Return field.GetValue(etc)
     End Function
     ''' <summary>
     ''' Calls a non-public method, such as a control's OnLostFocus, as Windows Forms would.
@@ -66,25 +79,45 @@ Public Module Harness
     ''' Edits a map grid as a user does: selects the cells from col to lastCol, types into col.
     ''' </summary>
     Public Sub editCells(ByVal grid As DataGridView, ByVal col As Integer, ByVal lastCol As Integer, ByVal text As String)
-        raise(grid, "OnGotFocus", EventArgs.Empty)
-        grid.CurrentCell = grid(col, 0)
-        For i As Integer = col To lastCol
-            grid(i, 0).Selected = True
-        Next
+        selectCells(grid, col, lastCol)
         grid.BeginEdit(True)
         grid.EditingControl.Text = text
         grid.EndEdit()
     End Sub
 
+    Public Sub showTab(ByVal name As String)
+        CType(etcField("etcTabControl"), TabControl).SelectedTab = etcField(name)
+    End Sub
+    Public Sub selectCells(ByVal grid As DataGridView, ByVal col As Integer, ByVal lastCol As Integer)
+        raise(grid, "OnGotFocus", EventArgs.Empty)
+        grid.CurrentCell = grid(col, 0)
+        For i As Integer = col To lastCol
+            grid(i, 0).Selected = True
+        Next
+    End Sub
     ''' <summary>
-    ''' The lines the ECU printed since the last call, once expected (if given) is among them.
+    ''' An address on this machine where nothing answers.
+    ''' </summary>
+    Public Function deadAddress() As String
+        Dim probe As New Net.Sockets.UdpClient(0)
+        deadAddress = "127.0.0.1:" & CType(probe.Client.LocalEndPoint, Net.IPEndPoint).Port
+        probe.Close()
+    End Function
+    Public Sub ecuPrinted(ByVal expected As String)
+        Assert.Contains(expected, ecuSaid(expected))
+    End Sub
+    ''' <summary>
+    ''' The lines the ECU printed and no call took yet: all of them, or those up to the first that holds
+    ''' expected, waiting for it a while; all, and none taken, when it does not come.
     ''' </summary>
     Public Function ecuSaid(ByVal expected As String) As String
-        Dim text As String = ""
+        Dim count As Integer, text As String = ""
         For tries As Integer = 1 To 40
             SyncLock ecuOutput
-                text = String.Join(vbLf, ecuOutput)
-                If expected Is Nothing OrElse text.Contains(expected) Then ecuOutput.Clear() : Exit For
+                count = If(expected Is Nothing, ecuOutput.Count, ecuOutput.FindIndex(Function(line) line.Contains(expected)) + 1)
+                text = String.Join(vbLf, ecuOutput.Take(If(count > 0, count, ecuOutput.Count)))
+                ecuOutput.RemoveRange(0, count)
+                If count > 0 OrElse expected Is Nothing Then Return text
             End SyncLock
             Threading.Thread.Sleep(50)
         Next
@@ -92,12 +125,11 @@ Public Module Harness
     End Function
 
     Private Sub start()
-        Dim probe As New Net.Sockets.UdpClient(0), port As Integer, ready As New Threading.ManualResetEvent(False)
-        port = CType(probe.Client.LocalEndPoint, Net.IPEndPoint).Port
-        probe.Close()
-        ecuAddress = "127.0.0.1:" & port
+        Dim ready As New Threading.ManualResetEvent(False)
+        ecuAddress = deadAddress()
+        Dim port As String = ecuAddress.Split(":"c)(1)
         Dim ecu As Process = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" {1} ""{2}""",
-            IO.Path.Combine(IO.Path.GetDirectoryName(GetType(Harness).Assembly.Location), "ecu.exe"), port, readingsFile)) With
+            IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ecu.exe"), port, readingsFile)) With
             {.UseShellExecute = False, .RedirectStandardOutput = True})
         AddHandler ecu.OutputDataReceived, Sub(sender, e)
                                                SyncLock ecuOutput
