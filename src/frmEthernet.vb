@@ -114,19 +114,9 @@ Public Class frmEthernet
                 Case 1
                     field(0, .etcGainP) : field(1, .etcGainI)
                 Case 2 To 9
-                    n = (block - 2) \ 2
-                    If block Mod 2 = 0 Then
-                        field(0, .etcTpsType(n)) : field(1, .etcTps0Percent(n)) : field(2, .etcTps100Percent(n))
-                    Else
-                        field(0, .etcTpsFilterType(n)) : field(1, .etcTpsLowRange(n)) : field(2, .etcTpsHighRange(n))
-                    End If
+                    sensorBlock(block - 2, .etcTpsType, .etcTpsFilterType, .etcTps0Percent, .etcTps100Percent, .etcTpsLowRange, .etcTpsHighRange)
                 Case 10 To 13
-                    n = (block - 10) \ 2
-                    If block Mod 2 = 0 Then
-                        field(0, .etcPpsType(n)) : field(1, .etcPps0Percent(n)) : field(2, .etcPps100Percent(n))
-                    Else
-                        field(0, .etcPpsFilterType(n)) : field(1, .etcPpsLowRange(n)) : field(2, .etcPpsHighRange(n))
-                    End If
+                    sensorBlock(block - 10, .etcPpsType, .etcPpsFilterType, .etcPps0Percent, .etcPps100Percent, .etcPpsLowRange, .etcPpsHighRange)
                 Case 14 To 19
                     map = New Short()() {.etcPpsSetpointArray, .etcTpsPrimarySetpointArray, .etcTpsSecondarySetpointArray}((block - 14) \ 2)
                     n = 6 * (block Mod 2)
@@ -135,6 +125,19 @@ Public Class frmEthernet
                     Next
             End Select
         End With
+    End Sub
+    ''' <summary>
+    ''' The k-th block of a sensor kind: sensor k \ 2's type and 0%/100% points for an even k, its filter
+    ''' and range limits for an odd one.
+    ''' </summary>
+    Private Sub sensorBlock(ByVal k As Integer, ByVal type() As Byte, ByVal filter() As Byte, ByVal zero() As Short,
+                            ByVal full() As Short, ByVal low() As Short, ByVal high() As Short)
+        Dim n As Integer = k \ 2
+        If k Mod 2 = 0 Then
+            field(0, type(n)) : field(1, zero(n)) : field(2, full(n))
+        Else
+            field(0, filter(n)) : field(1, low(n)) : field(2, high(n))
+        End If
     End Sub
     Private Sub field(ByVal i As Integer, ByRef value As Short)
         If blockStore Then
