@@ -24,7 +24,10 @@ Module ecu
         For i = 0 To UBound(blocks)
             blocks(i) = New Byte(ETC_BLOCK_SIZE - 1) {}
         Next
-        Using udp As New UdpClient(New IPEndPoint(IPAddress.Loopback, CInt(args(0))))
+        Using udp As New UdpClient()
+            ' Mono shares ports by default, which would let a client's own socket take this one.
+            udp.Client.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReuseAddress, False)
+            udp.Client.Bind(New IPEndPoint(IPAddress.Loopback, CInt(args(0))))
             Console.WriteLine("ECU stand-in listening on 127.0.0.1:" + args(0))
             Do
                 request = udp.Receive(from)
