@@ -51,7 +51,9 @@ Public Module Harness
         Next
         main.menuConnect.PerformClick()
         main.menuEtc.PerformClick()
-        ecuSaid(Nothing)
+        ' A code the program never sends marks the end of what opening printed.
+        ethernet.ResetEventCounters(0)
+        ecuSaid("reset event counters: 0")
         messages.Clear()
     End Sub
     ''' <summary>
@@ -137,7 +139,10 @@ Public Module Harness
                                                End SyncLock
                                            End Sub
         ecu.BeginOutputReadLine()
-        AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() ecu.Kill()
+        AddHandler AppDomain.CurrentDomain.DomainUnload, Sub()
+                                                             ecu.Kill()
+                                                             IO.File.Delete(readingsFile)
+                                                         End Sub
         ecuSaid("listening")
         uiThread = New Threading.Thread(
             Sub()
