@@ -3,7 +3,7 @@
 ''' </summary>
 Public Class EtcRuleTests
     <Fact>
-    Public Sub AnEcuThatDoesNotAnswerLeavesTheProgramOfflineAndSentNothingMore()
+    Public Sub AnEcuThatDoesNotAnswerLeavesTheProgramOfflineSendingNothing()
         ui(Sub()
                openConnected()
                ethernet.ecuAddress = deadAddress()
