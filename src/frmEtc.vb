@@ -1216,6 +1216,9 @@ Public Class frmEtc
             enableCheckBox(1).Checked = True
         End If
 
+        myTrackBar(0).Value = engineData.etcOpenLoopVoltage(0)
+        myTrackBar(1).Value = engineData.etcOpenLoopVoltage(1)
+
         ' The radio changes call updateManualMode, which has no setupFlag guard. It writes only
         ' when etcMode differs from the checked button.
         If engineData.etcMode = 0 Then
@@ -1778,11 +1781,14 @@ Public Class frmEtc
             Dim font As New Font(tabControl.Font, FontStyle.Bold)
             e.Graphics.DrawString(tabName, font,
                 Brushes.Black, tabBounds, stringFormat)
+            font.Dispose()
         Else
             Dim font As New Font(tabControl.Font, FontStyle.Regular)
             e.Graphics.DrawString(tabName, font,
                 Brushes.Black, tabBounds, stringFormat)
+            font.Dispose()
         End If
+        stringFormat.Dispose()
     End Sub
     ''' <summary>
     ''' Recolours the three map grids by enable state. When either channel is enabled, the PPS axis
@@ -1862,14 +1868,13 @@ Public Class frmEtc
         End If
     End Sub
     ''' <summary>
-    ''' Copies both bars whatever the sender, so one block 0 write carries both voltages. Setting
-    ''' Value in code, as updateManualMode does when zeroing a bar, also raises this and writes once
-    ''' setup is done.
+    ''' Stores the sender's bar as its channel's voltage; one block 0 write carries both voltages.
+    ''' Setting Value in code, as loadData does and updateManualMode does when zeroing a bar, also
+    ''' raises this and writes once setup is done.
     ''' </summary>
     Private Sub myTrackBarValueChanged(ByVal sender As Object, ByVal e As EventArgs)
         Dim index As String = CType(sender, TrackBar).Tag
-        engineData.etcOpenLoopVoltage(0) = myTrackBar(0).Value
-        engineData.etcOpenLoopVoltage(1) = myTrackBar(1).Value
+        engineData.etcOpenLoopVoltage(index) = myTrackBar(index).Value
         If setupFlag = False Then frmEthernet.WriteEtc(0)
         Call updateForm()
 

@@ -94,6 +94,14 @@ Public Class EtcJobTests
                ecuPrinted("block 0 written: 0 1 0 0 -25 0")
                Assert.Equal("ETC #2 Manual Voltage: -3.5", labels(1).Text)
                Assert.Equal("ETC #1 Manual Voltage: 0.0", labels(0).Text)
+               ' Stored voltages load into the bars, and moving one keeps the other's.
+               engineData.etcEnable(0) = 1 : engineData.etcOpenLoopVoltage(0) = 30 : engineData.etcOpenLoopVoltage(1) = 20
+               ethernet.WriteEtc(0)
+               main.menuConnect.PerformClick()
+               main.menuEtc.PerformClick()
+               Assert.Equal(20, bars(1).Value)
+               bars(0).Value = 40
+               ecuPrinted("block 0 written: 1 1 0 40 20 0")
            End Sub)
     End Sub
 
