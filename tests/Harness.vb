@@ -144,6 +144,9 @@ Public Module Harness
         ecuSaid("listening")
         uiThread = New Threading.Thread(
             Sub()
+                ' Visual styles first, as the program's start does, so that the display opens before
+                ' drawing opens and closes a connection of its own, which resets Xvfb under the next one.
+                Application.EnableVisualStyles()
                 mainForm = main
                 mainForm.Show()
                 Dim closer As New Timer With {.Interval = 50}
