@@ -247,8 +247,7 @@ Public Class frmEtc
     ''' the labels, because setupLabels and updateForm read controls created earlier.
     ''' </summary>
     Private Sub SetupFrame()
-        Dim i As Integer, j As Integer, k As Integer, temp1 As Integer, k1 As Integer, start As Integer, finish As Integer
-        Dim i1 As Integer, j1 As Integer
+        Dim i As Integer, j As Integer
         etcTabControl = New TabControl
         Me.Controls.Add(etcTabControl)
         With etcTabControl
@@ -523,9 +522,8 @@ Public Class frmEtc
     ''' the live-reading grids for both TPS tabs.
     ''' </summary>
     Private Sub setupSensorFrame()
-        Dim i As Integer, v1 As Integer, v2 As Integer
-        Dim j As Integer, k As Integer, temp1 As Integer, k1 As Integer, start As Integer, finish As Integer
-        Dim i1 As Integer, j1 As Integer
+        Dim i As Integer
+        Dim j As Integer
         For i = 0 To UBound(sensorFrame)
             sensorFrame(i) = New MyFrameBox
         Next
@@ -699,9 +697,8 @@ Public Class frmEtc
     ''' Pedal counterpart of setupSensorFrame, with two sensors and eight value boxes.
     ''' </summary>
     Private Sub setupPpsFrame()
-        Dim i As Integer, v1 As Integer, v2 As Integer
-        Dim j As Integer, k As Integer, temp1 As Integer, k1 As Integer, start As Integer, finish As Integer
-        Dim i1 As Integer, j1 As Integer
+        Dim i As Integer
+        Dim j As Integer
 
         For i = 0 To UBound(ppsFrame)
             ppsFrame(i) = New MyFrameBox
@@ -859,8 +856,8 @@ Public Class frmEtc
     Public Sub updateOutputs()
         frmEthernet.ReadEtcRealTime()
         Dim temp1 As String, temp2 As String, temp3 As String
-        Dim v1 As Integer, v2 As Integer, s1 As Integer, s2 As Integer, s3 As Integer, index As Object
-        Dim k1 As Integer, temp As Single, k2 As Integer, k3 As Integer
+        Dim v1 As Integer, index As Object
+        Dim temp As Single
 
         ' PWM units are shown x100 as duty cycle (e.g. 0.375 becomes "37.5 %"); analog units are
         ' shown as volts with two decimals. The row label is swapped on every refresh, before the
@@ -1048,9 +1045,7 @@ Public Class frmEtc
     ''' order of these steps matters.
     ''' </summary>
     Public Sub moveWindow()
-        Dim i As Integer, j As Integer, k As Integer, v1 As Integer, v2 As Integer, index As Object
-        Dim i1 As Integer, j1 As Integer, k1 As Integer, k2 As Integer, k3 As Integer, k4 As Integer
-        Dim w6 As Integer, h6 As Integer, k5 As Integer, k6 As Integer
+        Dim i As Integer, j As Integer
         enableCheckBox(0).Location = New Point(DATA_ROW_TRIM, DATA_ROW_TRIM)
         enableCheckBox(1).Location = New Point(enableCheckBox(0).Right + DATA_ROW_TRIM, DATA_ROW_TRIM)
 
@@ -1187,7 +1182,6 @@ Public Class frmEtc
         Next
 
         disableButton.Size = New Point(controlFrame.Width, 50)
-        w1 = (controlFrame.Width - disableButton.Width) / 2
         disableButton.Location = New Point(infoText.Right + DATA_ROW_TRIM, infoText.Top)
 
         ' afFrame is placed here, before controlFrame, whose X depends on afFrame.Right.
@@ -1201,8 +1195,7 @@ Public Class frmEtc
     ''' write nothing.
     ''' </summary>
     Private Sub loadData()
-        Dim temp As Single, w1 As Integer, v3 As Integer, v4 As Integer
-        Dim i As Integer, j As Integer, v1 As Integer, v2 As Integer, index As Object, temp1 As Byte, k As Integer, v5 As Integer, v6 As Integer, v7 As Integer, k1 As Integer
+        Dim v1 As Integer, v2 As Integer, temp1 As Byte, k As Integer
         Dim state As Boolean
         If engineData.etcEnable(0) = 0 Then
             enableCheckBox(0).Checked = False
@@ -1227,7 +1220,6 @@ Public Class frmEtc
             modeRadioButton(1).Checked = True
         End If
 
-        v1 = 0
         v2 = 0
         ' v1 walks the sensors and v2 the first of each sensor's four boxes (0, 4, 8, 12). Analog
         ' values show as volts (F2) and PWM as percent (F1). A not-defined type hides the four
@@ -1276,7 +1268,6 @@ Public Class frmEtc
             sensorFilterCombo(v1).SelectedIndex = engineData.etcTpsFilterType(v1)
         Next
 
-        v1 = 0
         v2 = 0
         For v1 = 0 To 1
             temp1 = engineData.etcPpsType(v1)
@@ -1346,7 +1337,7 @@ Public Class frmEtc
     ''' </summary>
     Private Sub updateSensorLabels()
 
-        Dim i As Integer, j As Integer, v1 As Integer, v2 As Integer, k1 As Integer, k2 As Integer, index As Object, temp As Byte
+        Dim i As Integer, k1 As Integer, k2 As Integer, temp As Byte
 
         k1 = 0
         k2 = 0
@@ -1378,7 +1369,7 @@ Public Class frmEtc
     End Sub
     Private Sub updatePpsLabels()
 
-        Dim i As Integer, j As Integer, v1 As Integer, v2 As Integer, k1 As Integer, k2 As Integer, temp As Byte
+        Dim i As Integer, k1 As Integer, k2 As Integer, temp As Byte
 
         k1 = 0
         k2 = 0
@@ -1467,8 +1458,7 @@ Public Class frmEtc
     ''' </summary>
     Private Sub sensorComboSelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
         Dim index As Integer
-        Dim state As Boolean = False
-        Dim temp As Integer, j As Integer
+        Dim temp As Integer
         If setupFlag Then Exit Sub
         index = CType(CType(sender, MyComboBox).Tag, Integer)
         temp = sensorCombo(index).SelectedIndex
@@ -1490,8 +1480,7 @@ Public Class frmEtc
     End Sub
     Private Sub sensorFilterComboSelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
         Dim index As Integer
-        Dim state As Boolean = False
-        Dim temp As Integer, j As Integer
+        Dim temp As Integer
         If setupFlag Then Exit Sub
         index = CType(CType(sender, MyComboBox).Tag, Integer)
         temp = sensorFilterCombo(index).SelectedIndex
@@ -1640,7 +1629,7 @@ Public Class frmEtc
     ''' full rectangle, and with nothing selected the previous bounds stay.
     ''' </summary>
     Private Sub FindMaxMinSelectedRegion(ByVal myGrid As simpleGrid)
-        Dim temp As Integer, k1 As Integer, i As Integer, j As Integer, k As Integer
+        Dim temp As Integer, k1 As Integer, j As Integer, k As Integer
         temp = myGrid.GetCellCount(DataGridViewElementStates.Selected)
         If temp <> 0 Then
             selectedRowMax = myGrid.SelectedCells(0).RowIndex
@@ -1664,7 +1653,7 @@ Public Class frmEtc
     ''' Changes go into engineData, are sent in block 1, and the boxes reload.
     ''' </summary>
     Private Sub controlTextLostFocus(ByVal sender As Object, ByVal e As EventArgs)
-        Dim i As Integer, j As Integer, temp As Short
+        Dim i As Integer, temp As Short
         Dim state As Boolean = False
         Dim temp1 As Single, t As MyTextBox
         If setupFlag Then Exit Sub
@@ -1723,12 +1712,8 @@ Public Class frmEtc
     ''' reloads. With no grid focused, only the message and the reload happen.
     ''' </summary>
     Private Sub smooth()
-        Dim i As Integer, j As Integer, v1 As Integer, v2 As Integer, incre As Single, max As Single
-        Dim min As Single, temp As Single, indexSave As Integer
-        Dim setFlag As Boolean = True
         Select Case gridWithFocus
             Case MY_GRID_NONE
-                setFlag = False
                 frmMain.myMsgBox("No Grid Selected!", myMsgBoxType.Critical)
             Case Else
                 Call FindMaxMinSelectedRegion(myGrid(gridWithFocus))
@@ -1935,8 +1920,7 @@ Public Class frmEtc
     ''' </summary>
     Private Sub ppsComboSelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
         Dim index As Integer
-        Dim state As Boolean = False
-        Dim temp As Integer, j As Integer
+        Dim temp As Integer
         If setupFlag Then Exit Sub
         index = CType(CType(sender, MyComboBox).Tag, Integer)
         temp = ppsCombo(index).SelectedIndex
@@ -1957,8 +1941,7 @@ Public Class frmEtc
 
     Private Sub ppsFilterComboSelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
         Dim index As Integer
-        Dim state As Boolean = False
-        Dim temp As Integer, j As Integer
+        Dim temp As Integer
         If setupFlag Then Exit Sub
         index = CType(CType(sender, MyComboBox).Tag, Integer)
         temp = ppsFilterCombo(index).SelectedIndex
@@ -2259,8 +2242,7 @@ Public Class frmEtc
     ''' once after all 11 points are set.
     ''' </summary>
     Private Sub afbuttonClick(ByVal sender As Object, ByVal e As EventArgs)
-        Dim index As Integer, i As Integer, incre As Single, temp1 As Single, min As Single, max As Single, temp As Single
-        index = CType(sender, Button).Tag
+        Dim i As Integer, incre As Single, temp1 As Single, min As Single, max As Single, temp As Single
 
         min = afText(1).SingleValue
         max = afText(0).SingleValue
