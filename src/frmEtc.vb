@@ -384,8 +384,7 @@ Public Class frmEtc
                 .Tag = i
                 .RowCount = 1
                 .ColumnCount = 11
-                ' DATA_ROW_TRIM (10) doubles as the 10 px margin throughout the layout code.
-                .Location = New Point(DATA_ROW_TRIM, 20)
+                .Location = New Point(10, 20)
                 .Visible = True
                 AddHandler .GotFocus, AddressOf myGridGotFocus
                 AddHandler .CellBeginEdit, AddressOf myGridBeginEdit
@@ -406,12 +405,12 @@ Public Class frmEtc
                 .TickStyle = TickStyle.Both
                 .Value = 0
                 .Tag = i
-                ' Tick spacing and large step are both 10 (DATA_ROW_TRIM). The -100..100 value is
+                ' Tick spacing and large step are both 10. The -100..100 value is
                 ' stored directly as etcOpenLoopVoltage, a percent of battery voltage (see
                 ' updateForm).
-                .TickFrequency = DATA_ROW_TRIM
+                .TickFrequency = 10
                 .SmallChange = 1
-                .LargeChange = DATA_ROW_TRIM
+                .LargeChange = 10
                 .Minimum = -100
                 .Maximum = 100
                 .Font = New Font("Arial", fontSize10, FontStyle.Regular)
@@ -1046,19 +1045,19 @@ Public Class frmEtc
     ''' </summary>
     Public Sub moveWindow()
         Dim i As Integer, j As Integer
-        enableCheckBox(0).Location = New Point(DATA_ROW_TRIM, DATA_ROW_TRIM)
-        enableCheckBox(1).Location = New Point(enableCheckBox(0).Right + DATA_ROW_TRIM, DATA_ROW_TRIM)
+        enableCheckBox(0).Location = New Point(10, 10)
+        enableCheckBox(1).Location = New Point(enableCheckBox(0).Right + 10, 10)
 
-        dataGrid.Location = New Point(DATA_ROW_TRIM, enableCheckBox(0).Bottom + DATA_ROW_TRIM)
+        dataGrid.Location = New Point(10, enableCheckBox(0).Bottom + 10)
 
-        infoText.Location = New Point(DATA_ROW_TRIM, dataGrid.Bottom + DATA_ROW_TRIM)
+        infoText.Location = New Point(10, dataGrid.Bottom + 10)
         infoText.Width = dataGrid.Width
         infoText.Height = Me.ClientSize.Height - dataGrid.Bottom - 20
         moveTab()
 
         ' The 200 px gap leaves room for the mode buttons and the 180 px track bars, which sit at
         ' dataGrid.Right + 10 between the grid and the tabs.
-        etcTabControl.Location = New Point(dataGrid.Right + 200, DATA_ROW_TRIM)
+        etcTabControl.Location = New Point(dataGrid.Right + 200, 10)
         etcTabControl.Height = Me.ClientSize.Height - 20
         etcTabControl.Width = Me.ClientSize.Width - dataGrid.Width - 30
 
@@ -1067,16 +1066,16 @@ Public Class frmEtc
             sensorFrame(i).Size = New Point(w2, h2)
         Next
         ' Frames 0/1 and 2/3 are on different tabs, so both pairs take the same position.
-        sensorFrame(0).Location = New Point(DATA_ROW_TRIM, DATA_ROW_TRIM)
-        sensorFrame(1).Location = New Point(sensorFrame(0).Left, sensorFrame(0).Bottom + DATA_ROW_TRIM)
-        sensorFrame(2).Location = New Point(DATA_ROW_TRIM, DATA_ROW_TRIM)
-        sensorFrame(3).Location = New Point(sensorFrame(2).Left, sensorFrame(2).Bottom + DATA_ROW_TRIM)
+        sensorFrame(0).Location = New Point(10, 10)
+        sensorFrame(1).Location = New Point(sensorFrame(0).Left, sensorFrame(0).Bottom + 10)
+        sensorFrame(2).Location = New Point(10, 10)
+        sensorFrame(3).Location = New Point(sensorFrame(2).Left, sensorFrame(2).Bottom + 10)
 
         Dim w1 As Integer
         ' Right-aligns the combo in the frame with a 10 px margin.
-        w1 = sensorFrame(0).Width - sensorCombo(0).Width - DATA_ROW_TRIM
+        w1 = sensorFrame(0).Width - sensorCombo(0).Width - 10
         For i = 0 To UBound(sensorCombo)
-            sensorComboLabel(i).Location = New Point(DATA_ROW_TRIM, 20)
+            sensorComboLabel(i).Location = New Point(10, 20)
             sensorCombo(i).Location = New Point(w1, 18)
         Next
 
@@ -1084,109 +1083,109 @@ Public Class frmEtc
         ' i steps 0, 4, 8, 12 through the sensorLabel groups while j steps through the four
         ' frames.
         For i = 0 To 12 Step 4
-            sensorLabel(i).Location = New Point(DATA_ROW_TRIM, sensorComboLabel(j).Bottom + DATA_ROW_TRIM)
-            sensorLabel(i + 1).Location = New Point(DATA_ROW_TRIM, sensorLabel(i).Bottom + DATA_ROW_TRIM)
-            sensorLabel(i + 2).Location = New Point(DATA_ROW_TRIM, sensorLabel(i + 1).Bottom + DATA_ROW_TRIM)
-            sensorLabel(i + 3).Location = New Point(DATA_ROW_TRIM, sensorLabel(i + 2).Bottom + DATA_ROW_TRIM)
+            sensorLabel(i).Location = New Point(10, sensorComboLabel(j).Bottom + 10)
+            sensorLabel(i + 1).Location = New Point(10, sensorLabel(i).Bottom + 10)
+            sensorLabel(i + 2).Location = New Point(10, sensorLabel(i + 1).Bottom + 10)
+            sensorLabel(i + 3).Location = New Point(10, sensorLabel(i + 2).Bottom + 10)
 
-            sensorFilterLabel(j).Location = New Point(DATA_ROW_TRIM, sensorLabel(i + 3).Bottom + DATA_ROW_TRIM)
+            sensorFilterLabel(j).Location = New Point(10, sensorLabel(i + 3).Bottom + 10)
             sensorFilterCombo(j).Location = New Point(w1, sensorFilterLabel(j).Top)
 
             j = j + 1
         Next
 
-        w1 = sensorFrame(0).Width - sensorText(0).Width - DATA_ROW_TRIM
+        w1 = sensorFrame(0).Width - sensorText(0).Width - 10
         For i = 0 To UBound(sensorText)
             ' Moves each box 2 px up to line it up with its label.
             sensorText(i).Location = New Point(w1, sensorLabel(i).Top - 2)
         Next
 
-        tps1SensorGrid.Location = New Point(sensorFrame(0).Right + DATA_ROW_TRIM, sensorFrame(0).Top)
-        tps2SensorGrid.Location = New Point(sensorFrame(2).Right + DATA_ROW_TRIM, sensorFrame(2).Top)
+        tps1SensorGrid.Location = New Point(sensorFrame(0).Right + 10, sensorFrame(0).Top)
+        tps2SensorGrid.Location = New Point(sensorFrame(2).Right + 10, sensorFrame(2).Top)
 
         ' ---------------------------------------------------
 
-        modeRadioButton(0).Location = New Point(dataGrid.Right + DATA_ROW_TRIM, 50)
-        modeRadioButton(1).Location = New Point(modeRadioButton(0).Left, modeRadioButton(0).Bottom + DATA_ROW_TRIM)
+        modeRadioButton(0).Location = New Point(dataGrid.Right + 10, 50)
+        modeRadioButton(1).Location = New Point(modeRadioButton(0).Left, modeRadioButton(0).Bottom + 10)
         myTrackBarLabel(0).Location = New Point(modeRadioButton(0).Left, modeRadioButton(1).Bottom + 20)
-        myTrackBar(0).Location = New Point(modeRadioButton(0).Left, myTrackBarLabel(0).Bottom + DATA_ROW_TRIM)
+        myTrackBar(0).Location = New Point(modeRadioButton(0).Left, myTrackBarLabel(0).Bottom + 10)
 
         myTrackBarLabel(1).Location = New Point(modeRadioButton(0).Left, myTrackBar(0).Bottom + 50)
-        myTrackBar(1).Location = New Point(modeRadioButton(0).Left, myTrackBarLabel(1).Bottom + DATA_ROW_TRIM)
+        myTrackBar(1).Location = New Point(modeRadioButton(0).Left, myTrackBarLabel(1).Bottom + 10)
 
-        calFrame.Location = New Point(DATA_ROW_TRIM, 20)
+        calFrame.Location = New Point(10, 20)
         calFrame.Size = New Point(600, 225)
         For i = 0 To UBound(frame)
             frame(i).Size = New Point(calFrame.Width - 20, 60)
         Next
-        frame(0).Location = New Point(DATA_ROW_TRIM, 20)
-        frame(1).Location = New Point(frame(0).Left, frame(0).Bottom + DATA_ROW_TRIM)
-        frame(2).Location = New Point(frame(0).Left, frame(1).Bottom + DATA_ROW_TRIM)
+        frame(0).Location = New Point(10, 20)
+        frame(1).Location = New Point(frame(0).Left, frame(0).Bottom + 10)
+        frame(2).Location = New Point(frame(0).Left, frame(1).Bottom + 10)
 
         '------------------------------------
 
         For i = 0 To 1
             ppsFrame(i).Size = New Point(w2, h2)
         Next
-        ppsFrame(0).Location = New Point(DATA_ROW_TRIM, DATA_ROW_TRIM)
+        ppsFrame(0).Location = New Point(10, 10)
         ' Placed from sensorFrame(0).Bottom. Both frames are w2 x h2 at top 10, so the two Bottoms
         ' are equal.
-        ppsFrame(1).Location = New Point(DATA_ROW_TRIM, sensorFrame(0).Bottom + DATA_ROW_TRIM)
+        ppsFrame(1).Location = New Point(10, sensorFrame(0).Bottom + 10)
 
-        w1 = ppsFrame(0).Width - ppsCombo(0).Width - DATA_ROW_TRIM
+        w1 = ppsFrame(0).Width - ppsCombo(0).Width - 10
         For i = 0 To UBound(ppsCombo)
-            ppsComboLabel(i).Location = New Point(DATA_ROW_TRIM, 20)
+            ppsComboLabel(i).Location = New Point(10, 20)
             ppsCombo(i).Location = New Point(w1, 18)
         Next
 
         j = 0
         For i = 0 To 6 Step 4
-            ppsLabel(i).Location = New Point(DATA_ROW_TRIM, ppsComboLabel(j).Bottom + DATA_ROW_TRIM)
-            ppsLabel(i + 1).Location = New Point(DATA_ROW_TRIM, ppsLabel(i).Bottom + DATA_ROW_TRIM)
-            ppsLabel(i + 2).Location = New Point(DATA_ROW_TRIM, ppsLabel(i + 1).Bottom + DATA_ROW_TRIM)
-            ppsLabel(i + 3).Location = New Point(DATA_ROW_TRIM, ppsLabel(i + 2).Bottom + DATA_ROW_TRIM)
+            ppsLabel(i).Location = New Point(10, ppsComboLabel(j).Bottom + 10)
+            ppsLabel(i + 1).Location = New Point(10, ppsLabel(i).Bottom + 10)
+            ppsLabel(i + 2).Location = New Point(10, ppsLabel(i + 1).Bottom + 10)
+            ppsLabel(i + 3).Location = New Point(10, ppsLabel(i + 2).Bottom + 10)
 
-            ppsFilterLabel(j).Location = New Point(DATA_ROW_TRIM, ppsLabel(i + 3).Bottom + DATA_ROW_TRIM)
+            ppsFilterLabel(j).Location = New Point(10, ppsLabel(i + 3).Bottom + 10)
             ppsFilterCombo(j).Location = New Point(w1, ppsFilterLabel(j).Top)
 
             j = j + 1
         Next
 
-        w1 = ppsFrame(0).Width - ppsText(0).Width - DATA_ROW_TRIM
+        w1 = ppsFrame(0).Width - ppsText(0).Width - 10
         For i = 0 To UBound(ppsText)
             ppsText(i).Location = New Point(w1, ppsLabel(i).Top - 2)
         Next
-        ppsSensorGrid.Location = New Point(ppsFrame(0).Right + DATA_ROW_TRIM, ppsFrame(0).Top)
+        ppsSensorGrid.Location = New Point(ppsFrame(0).Right + 10, ppsFrame(0).Top)
 
-        ppsInfoText.Location = New Point(ppsFrame(0).Right + DATA_ROW_TRIM, ppsFrame(1).Top)
+        ppsInfoText.Location = New Point(ppsFrame(0).Right + 10, ppsFrame(1).Top)
         ppsInfoText.Width = ppsSensorGrid.Width
         ppsInfoText.Height = ppsFrame(1).Height
 
-        tps1InfoText.Location = New Point(sensorFrame(0).Right + DATA_ROW_TRIM, sensorFrame(1).Top)
+        tps1InfoText.Location = New Point(sensorFrame(0).Right + 10, sensorFrame(1).Top)
         tps1InfoText.Width = tps1SensorGrid.Width
         tps1InfoText.Height = sensorFrame(1).Height
 
         ' Positioned from the TPS 1 frames and grid. The TPS 2 frames and grid have the same size
         ' and position on their own tab.
-        tps2InfoText.Location = New Point(sensorFrame(0).Right + DATA_ROW_TRIM, sensorFrame(1).Top)
+        tps2InfoText.Location = New Point(sensorFrame(0).Right + 10, sensorFrame(1).Top)
         tps2InfoText.Width = tps1SensorGrid.Width
         tps2InfoText.Height = sensorFrame(1).Height
 
         controlFrame.Size = New Point(200, 100)
-        controlLabel(0).Location = New Point(DATA_ROW_TRIM, 20)
+        controlLabel(0).Location = New Point(10, 20)
         For i = 1 To UBound(controlLabel)
-            controlLabel(i).Location = New Point(DATA_ROW_TRIM, controlLabel(i - 1).Bottom + DATA_ROW_TRIM)
+            controlLabel(i).Location = New Point(10, controlLabel(i - 1).Bottom + 10)
         Next
         For i = 0 To UBound(controlText)
-            controlText(i).Location = New Point(controlFrame.Width - controlText(0).Width - DATA_ROW_TRIM, controlLabel(i).Top - LabelToTextBoxOffset)
+            controlText(i).Location = New Point(controlFrame.Width - controlText(0).Width - 10, controlLabel(i).Top - LabelToTextBoxOffset)
         Next
 
         disableButton.Size = New Point(controlFrame.Width, 50)
-        disableButton.Location = New Point(infoText.Right + DATA_ROW_TRIM, infoText.Top)
+        disableButton.Location = New Point(infoText.Right + 10, infoText.Top)
 
         ' afFrame is placed here, before controlFrame, whose X depends on afFrame.Right.
-        afFrame.Location = New Point(calFrame.Left, calFrame.Bottom + DATA_ROW_TRIM)
-        controlFrame.Location = New Point(afFrame.Right + DATA_ROW_TRIM, calFrame.Bottom + DATA_ROW_TRIM)
+        afFrame.Location = New Point(calFrame.Left, calFrame.Bottom + 10)
+        controlFrame.Location = New Point(afFrame.Right + 10, calFrame.Bottom + 10)
 
     End Sub
     ''' <summary>
@@ -2227,13 +2226,13 @@ Public Class frmEtc
         afText(1).Width = 50
         afText(0).Text = "100.0"
         afText(1).Text = "0.0"
-        afLabel(0).Location = New Point(DATA_ROW_TRIM, 20)
-        afLabel(1).Location = New Point(DATA_ROW_TRIM, afLabel(0).Bottom + DATA_ROW_TRIM)
+        afLabel(0).Location = New Point(10, 20)
+        afLabel(1).Location = New Point(10, afLabel(0).Bottom + 10)
         afText(0).Location = New Point(50, 20 - LabelToTextBoxOffset)
-        afText(1).Location = New Point(50, afLabel(0).Bottom + DATA_ROW_TRIM - LabelToTextBoxOffset)
+        afText(1).Location = New Point(50, afLabel(0).Bottom + 10 - LabelToTextBoxOffset)
 
-        afButton(0).Location = New Point(DATA_ROW_TRIM, afText(1).Bottom + DATA_ROW_TRIM)
-        afButton(1).Location = New Point(afButton(0).Left, afButton(0).Bottom + DATA_ROW_TRIM)
+        afButton(0).Location = New Point(10, afText(1).Bottom + 10)
+        afButton(1).Location = New Point(afButton(0).Left, afButton(0).Bottom + 10)
 
     End Sub
     ''' <summary>
