@@ -817,33 +817,33 @@ Public Class frmEtc
     ''' </summary>
     Public Sub setupLabels()
 
-        dataGrid.Item(0, 0).Value = "State"
-        dataGrid.Item(0, 1).Value = "PPS"
-        dataGrid.Item(0, 3).Value = "TPS #1"
-        dataGrid.Item(0, 4).Value = "TPS #2"
-        dataGrid.Item(0, 2).Value = "Desired TPS"
-        dataGrid.Item(0, 6).Value = "ETC #1"
-        dataGrid.Item(0, 7).Value = "ETC #2"
+        dataGrid.Item(0, DATA_ROW_STATE).Value = "State"
+        dataGrid.Item(0, DATA_ROW_PPS).Value = "PPS"
+        dataGrid.Item(0, DATA_ROW_TPS_1).Value = "TPS #1"
+        dataGrid.Item(0, DATA_ROW_TPS_2).Value = "TPS #2"
+        dataGrid.Item(0, DATA_ROW_TPS_DESIRED).Value = "Desired TPS"
+        dataGrid.Item(0, DATA_ROW_CONTROL_VALUE_1).Value = "ETC #1"
+        dataGrid.Item(0, DATA_ROW_CONTROL_VALUE_2).Value = "ETC #2"
         dataGrid.Item(0, DATA_ROW_TRIM).Value = "Trim"
         ' The Trim row is hidden, but because it has a label it still gets "--" while offline.
         dataGrid.Rows(DATA_ROW_TRIM).Visible = False
-        dataGrid.Item(0, 9).Value = "Pedal to TPS"
+        dataGrid.Item(0, DATA_ROW_MODE_SWITCH).Value = "Pedal to TPS"
 
-        tps1SensorGrid.Item(0, 0).Value = "Voltage (1A)"
-        tps1SensorGrid.Item(0, 1).Value = "Percent (1A)"
-        tps1SensorGrid.Item(0, 4).Value = "Voltage (1B)"
-        tps1SensorGrid.Item(0, 5).Value = "Percent (1B)"
+        tps1SensorGrid.Item(0, DATA_ROW_TPS_VOLTAGE_A).Value = "Voltage (1A)"
+        tps1SensorGrid.Item(0, DATA_ROW_TPS_PERCENT_A).Value = "Percent (1A)"
+        tps1SensorGrid.Item(0, DATA_ROW_TPS_VOLTAGE_B).Value = "Voltage (1B)"
+        tps1SensorGrid.Item(0, DATA_ROW_TPS_PERCENT_B).Value = "Percent (1B)"
 
-        tps2SensorGrid.Item(0, 0).Value = "Voltage (2A)"
-        tps2SensorGrid.Item(0, 1).Value = "Percent (2A)"
-        tps2SensorGrid.Item(0, 4).Value = "Voltage (2B)"
-        tps2SensorGrid.Item(0, 5).Value = "Percent (2B)"
+        tps2SensorGrid.Item(0, DATA_ROW_TPS_VOLTAGE_A).Value = "Voltage (2A)"
+        tps2SensorGrid.Item(0, DATA_ROW_TPS_PERCENT_A).Value = "Percent (2A)"
+        tps2SensorGrid.Item(0, DATA_ROW_TPS_VOLTAGE_B).Value = "Voltage (2B)"
+        tps2SensorGrid.Item(0, DATA_ROW_TPS_PERCENT_B).Value = "Percent (2B)"
 
 
-        ppsSensorGrid.Item(0, 0).Value = "Voltage (A)"
-        ppsSensorGrid.Item(0, 1).Value = "Percent (A)"
-        ppsSensorGrid.Item(0, 4).Value = "Voltage (B)"
-        ppsSensorGrid.Item(0, 5).Value = "Percent (B)"
+        ppsSensorGrid.Item(0, DATA_ROW_PPS_VOLTAGE_A).Value = "Voltage (A)"
+        ppsSensorGrid.Item(0, DATA_ROW_PPS_PERCENT_A).Value = "Percent (A)"
+        ppsSensorGrid.Item(0, DATA_ROW_PPS_VOLTAGE_B).Value = "Voltage (B)"
+        ppsSensorGrid.Item(0, DATA_ROW_PPS_PERCENT_B).Value = "Percent (B)"
 
     End Sub
 
@@ -854,7 +854,7 @@ Public Class frmEtc
     ''' </summary>
     Public Sub updateOutputs()
         frmEthernet.ReadEtcRealTime()
-        Dim temp1 As String, temp2 As String, temp3 As String
+        Dim temp1 As String, temp2 As String
         Dim v1 As Integer, index As Object
         Dim temp As Single
 
@@ -862,19 +862,19 @@ Public Class frmEtc
         ' shown as volts with two decimals. The row label is swapped on every refresh, before the
         ' offline check, so it follows type changes.
         If engineData.etcPpsType(0) = ETC_SENSOR_TYPE_PWM Then
-            ppsSensorGrid.Item(0, 0).Value = "Duty Cycle (A)"
+            ppsSensorGrid.Item(0, DATA_ROW_PPS_VOLTAGE_A).Value = "Duty Cycle (A)"
             temp = realTimeData.etcPpsAunits * 100
             temp1 = temp.ToString("F1") + " %"
         Else
-            ppsSensorGrid.Item(0, 0).Value = "Voltage (A)"
+            ppsSensorGrid.Item(0, DATA_ROW_PPS_VOLTAGE_A).Value = "Voltage (A)"
             temp1 = realTimeData.etcPpsAunits.ToString("F2") + " V"
         End If
         If engineData.etcPpsType(1) = ETC_SENSOR_TYPE_PWM Then
-            ppsSensorGrid.Item(0, 4).Value = "Duty Cycle (B)"
+            ppsSensorGrid.Item(0, DATA_ROW_PPS_VOLTAGE_B).Value = "Duty Cycle (B)"
             temp = realTimeData.etcPpsBunits * 100
             temp2 = temp.ToString("F1") + " %"
         Else
-            ppsSensorGrid.Item(0, 4).Value = "Voltage (B)"
+            ppsSensorGrid.Item(0, DATA_ROW_PPS_VOLTAGE_B).Value = "Voltage (B)"
             temp2 = realTimeData.etcPpsBunits.ToString("F2") + " V"
         End If
 
@@ -911,15 +911,14 @@ Public Class frmEtc
         Else
 
             If engineData.etcEnable(0) > 0 Or engineData.etcEnable(1) > 0 Then
-                temp3 = ""
                 ' The State row is always left empty.
-                dataGrid.Item(1, 0).Value = temp3
-                dataGrid.Item(1, 1).Value = realTimeData.etcPpsPercent.ToString("F1") + " %"
-                dataGrid.Item(1, 2).Value = realTimeData.etcTpsDesiredPercent.ToString("F1") + " %"
-                dataGrid.Item(1, 3).Value = realTimeData.etc1TpsPercent.ToString("F1") + " %"
-                dataGrid.Item(1, 6).Value = realTimeData.etc1ControlVoltage.ToString("F1") + " V"
-                dataGrid.Item(1, 4).Value = realTimeData.etc2TpsPercent.ToString("F1") + " %"
-                dataGrid.Item(1, 7).Value = realTimeData.etc2ControlVoltage.ToString("F1") + " V"
+                dataGrid.Item(1, DATA_ROW_STATE).Value = ""
+                dataGrid.Item(1, DATA_ROW_PPS).Value = realTimeData.etcPpsPercent.ToString("F1") + " %"
+                dataGrid.Item(1, DATA_ROW_TPS_DESIRED).Value = realTimeData.etcTpsDesiredPercent.ToString("F1") + " %"
+                dataGrid.Item(1, DATA_ROW_TPS_1).Value = realTimeData.etc1TpsPercent.ToString("F1") + " %"
+                dataGrid.Item(1, DATA_ROW_CONTROL_VALUE_1).Value = realTimeData.etc1ControlVoltage.ToString("F1") + " V"
+                dataGrid.Item(1, DATA_ROW_TPS_2).Value = realTimeData.etc2TpsPercent.ToString("F1") + " %"
+                dataGrid.Item(1, DATA_ROW_CONTROL_VALUE_2).Value = realTimeData.etc2ControlVoltage.ToString("F1") + " V"
                 If realTimeData.etcSystemMode = 0 Then
                     dataGrid.Item(1, DATA_ROW_MODE_SWITCH).Value = "Primary"
                 Else
@@ -933,14 +932,14 @@ Public Class frmEtc
                 If index = TAB_TAG_SETUP Then
 
                 ElseIf index = TAB_TAG_PPS Then
-                    ppsSensorGrid.Item(1, 0).Value = temp1
-                    ppsSensorGrid.Item(1, 4).Value = temp2
+                    ppsSensorGrid.Item(1, DATA_ROW_PPS_VOLTAGE_A).Value = temp1
+                    ppsSensorGrid.Item(1, DATA_ROW_PPS_VOLTAGE_B).Value = temp2
                     ppsSensorGrid.Item(1, DATA_ROW_PPS_PERCENT_A).Value = realTimeData.etcPpsApercent.ToString("F1") + " %"
                     ppsSensorGrid.Item(1, DATA_ROW_PPS_PERCENT_B).Value = realTimeData.etcPpsBpercent.ToString("F1") + " %"
                     ppsInfoText.Text = decodeSensorStatusConfig(realTimeData.etcPpsSensorStatus, realTimeData.etcPpsConfigStatus)
                 ElseIf index = TAB_TAG_TPS_1 Then
-                    tps1SensorGrid.Item(1, 0).Value = realTimeData.etcA1TpsUnits.ToString("F2") + " V"
-                    tps1SensorGrid.Item(1, 4).Value = realTimeData.etcB1TpsUnits.ToString("F2") + " V"
+                    tps1SensorGrid.Item(1, DATA_ROW_TPS_VOLTAGE_A).Value = realTimeData.etcA1TpsUnits.ToString("F2") + " V"
+                    tps1SensorGrid.Item(1, DATA_ROW_TPS_VOLTAGE_B).Value = realTimeData.etcB1TpsUnits.ToString("F2") + " V"
                     tps1SensorGrid.Item(1, DATA_ROW_TPS_PERCENT_A).Value = realTimeData.etcA1TpsPercent.ToString("F1") + " %"
                     tps1SensorGrid.Item(1, DATA_ROW_TPS_PERCENT_B).Value = realTimeData.etcB1TpsPercent.ToString("F1") + " %"
                     ' A disabled channel shows "Not Enabled" instead of its decoded status, while
@@ -951,8 +950,8 @@ Public Class frmEtc
                         tps1InfoText.Text = "Not Enabled"
                     End If
                 ElseIf index = TAB_TAG_TPS_2 Then
-                    tps2SensorGrid.Item(1, 0).Value = realTimeData.etcA2TpsUnits.ToString("F2") + " V"
-                    tps2SensorGrid.Item(1, 4).Value = realTimeData.etcB2TpsUnits.ToString("F2") + " V"
+                    tps2SensorGrid.Item(1, DATA_ROW_TPS_VOLTAGE_A).Value = realTimeData.etcA2TpsUnits.ToString("F2") + " V"
+                    tps2SensorGrid.Item(1, DATA_ROW_TPS_VOLTAGE_B).Value = realTimeData.etcB2TpsUnits.ToString("F2") + " V"
                     tps2SensorGrid.Item(1, DATA_ROW_TPS_PERCENT_A).Value = realTimeData.etcA2TpsPercent.ToString("F1") + " %"
                     tps2SensorGrid.Item(1, DATA_ROW_TPS_PERCENT_B).Value = realTimeData.etcB2TpsPercent.ToString("F1") + " %"
                     If engineData.etcEnable(1) > 0 Then
@@ -1785,7 +1784,7 @@ Public Class frmEtc
         For k = 0 To UBound(myGrid)
 
             If engineData.etcEnable(0) > 0 Or engineData.etcEnable(1) > 0 Then
-                If k = 2 Then
+                If k = MY_GRID_PPS Then
                     fColor = axisForeColor
                     bColor = axisBackColor
                 Else
@@ -1816,21 +1815,21 @@ Public Class frmEtc
                 .Width = .Columns(0).Width * .ColumnCount + 4
             End With
         Next
-        ' Rows 3 and 6 follow channel 1, and rows 4 and 7 follow channel 2.
+        ' Each channel's TPS and ETC rows show only while that channel is enabled.
         If engineData.etcEnable(0) > 0 Then
             enableFlag = True
         Else
             enableFlag = False
         End If
-        dataGrid.Rows(3).Visible = enableFlag ' TPS 1
-        dataGrid.Rows(6).Visible = enableFlag ' Control 1
+        dataGrid.Rows(DATA_ROW_TPS_1).Visible = enableFlag
+        dataGrid.Rows(DATA_ROW_CONTROL_VALUE_1).Visible = enableFlag
         If engineData.etcEnable(1) > 0 Then
             enableFlag = True
         Else
             enableFlag = False
         End If
-        dataGrid.Rows(4).Visible = enableFlag
-        dataGrid.Rows(7).Visible = enableFlag
+        dataGrid.Rows(DATA_ROW_TPS_2).Visible = enableFlag
+        dataGrid.Rows(DATA_ROW_CONTROL_VALUE_2).Visible = enableFlag
         updateManualMode()
     End Sub
     ''' <summary>
