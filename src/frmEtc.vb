@@ -264,7 +264,7 @@ Public Class frmEtc
         setupTab.Tag = TAB_TAG_SETUP
 
         ppsTab = New TabPage
-        etcTabControl.Controls.Add((ppsTab))
+        etcTabControl.Controls.Add(ppsTab)
         ppsTab.Text = "Pedal Config"
         ppsTab.Tag = TAB_TAG_PPS
 
@@ -1034,7 +1034,7 @@ Public Class frmEtc
     ''' Resize fires when SetupWindow sets ClientSize before the controls exist; setupFlag skips it
     ''' at that point.
     ''' </summary>
-    Private Sub frmThrottleByWire_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
+    Private Sub frmEtc_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
         If setupFlag = True Then Exit Sub
         moveTab()
     End Sub
@@ -1312,7 +1312,7 @@ Public Class frmEtc
 
         ' One map column per array element, indices 0..10. All three arrays use the PPS array's
         ' bound.
-        For v1 = 0 To (UBound(engineData.etcPpsSetpointArray))
+        For v1 = 0 To UBound(engineData.etcPpsSetpointArray)
             myGrid(MY_GRID_PPS).Item(v1, 0).Value = EcuUnitsToPwm(engineData.etcPpsSetpointArray(v1)).ToString("F1")
             myGrid(MY_GRID_TPS_PRI).Item(v1, 0).Value = EcuUnitsToPwm(engineData.etcTpsPrimarySetpointArray(v1)).ToString("F1")
             myGrid(MY_GRID_TPS_SEC).Item(v1, 0).Value = EcuUnitsToPwm(engineData.etcTpsSecondarySetpointArray(v1)).ToString("F1")
@@ -1856,7 +1856,7 @@ Public Class frmEtc
     ''' raises this and writes once setup is done.
     ''' </summary>
     Private Sub myTrackBarValueChanged(ByVal sender As Object, ByVal e As EventArgs)
-        Dim index As String = CType(sender, TrackBar).Tag
+        Dim index As Integer = CType(sender, TrackBar).Tag
         engineData.etcOpenLoopVoltage(index) = myTrackBar(index).Value
         If setupFlag = False Then frmEthernet.WriteEtc(0)
         Call updateForm()
@@ -2240,17 +2240,14 @@ Public Class frmEtc
     ''' once after all 11 points are set.
     ''' </summary>
     Private Sub afbuttonClick(ByVal sender As Object, ByVal e As EventArgs)
-        Dim i As Integer, incre As Single, temp1 As Single, min As Single, max As Single, temp As Single
+        Dim i As Integer, incre As Single, min As Single, max As Single, temp As Single
 
         min = afText(1).SingleValue
         max = afText(0).SingleValue
         If min < max Then
-            i = 10
-            temp = max
-            temp1 = min
-            incre = (temp - temp1) / i
+            incre = (max - min) / 10
             For i = 0 To 10
-                temp = temp1 + incre * i
+                temp = min + incre * i
                 adjustArray(temp, i, 0, MY_GRID_PPS)
             Next
             writeEtcArrays(MY_GRID_PPS)
