@@ -521,8 +521,7 @@ Public Class frmEtc
     ''' the live-reading grids for both TPS tabs.
     ''' </summary>
     Private Sub setupSensorFrame()
-        Dim i As Integer
-        Dim j As Integer
+        Dim i As Integer, j As Integer
         For i = 0 To UBound(sensorFrame)
             sensorFrame(i) = New MyFrameBox
         Next
@@ -696,8 +695,7 @@ Public Class frmEtc
     ''' Pedal counterpart of setupSensorFrame, with two sensors and eight value boxes.
     ''' </summary>
     Private Sub setupPpsFrame()
-        Dim i As Integer
-        Dim j As Integer
+        Dim i As Integer, j As Integer
 
         For i = 0 To UBound(ppsFrame)
             ppsFrame(i) = New MyFrameBox
